@@ -35,6 +35,7 @@ Module modLMInterface
 
     '   *** PUT FEATURE NAMES AND PROGRAM LEVEL IN PARALLEL ARRAYS ***
     Private NumberFeatures As Long
+    Friend ProgramLevel As Long
 
     Private FeatureNames() As String, FeatureLevels() As Long, LicenseVersions() As String
 
@@ -47,6 +48,7 @@ Module modLMInterface
 
     Private LevelFileName As String
     Private LmHostFileName As String     'Holds name of LMHOST.ini file
+    Friend ExecutableFilePath As String   'Folder of EvlaRix.dll, ending with a separator
 
     Private Const NUMBER_OF_SERVERS As Short = 10
     Private Server_List(NUMBER_OF_SERVERS) As String
@@ -72,6 +74,11 @@ Module modLMInterface
     Private hlSafeNetdll As Integer
     Private hlRMSdll As Integer
     Public LocalApplicationDataPath As String
+
+    ' The sums of the vendor text are not shipped. Enc never returns a negative number, so no
+    ' vendor text matches these and every licence fails the vendor check.
+    Private Const VendorAns As Double = -1
+    Private Const MP As Double = -1
 
     '+ new records
     Structure SYSTEM_INFO
@@ -149,7 +156,9 @@ ErrHandler:
     End Function
     Public Sub SentinelLM()
 
+        OpenSentinelLMLogFile()
         InitLMConstants()
+        LicenseManager()
 
     End Sub
 
@@ -522,6 +531,7 @@ FoundLicense:
     Private Sub OpenSentinelLMLogFile()
         LocalApplicationDataPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
         LocalApplicationDataPath = LocalApplicationDataPath & "\LormeRo"
+        My.Computer.FileSystem.CreateDirectory(LocalApplicationDataPath)
         LogFileName = LocalApplicationDataPath & "\ZENLELIX_SentinelLM.log"
         ' The old log is deleted on each start, and WriteErrorLog then appends to the new one.
         KillFile(LogFileName)
