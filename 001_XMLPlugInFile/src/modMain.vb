@@ -139,10 +139,10 @@ Module modMain
     ''' Directory.CreateDirectory throws rather than returning when it cannot create the folder, so
     ''' that failure reaches the caller's Catch.
     ''' </summary>
-    Private Function DirectoryExists(ByVal XMLFIleName As String) As Boolean
-        If Directory.Exists(XMLFIleName & "\Autodesk\Revit\Addins\2018") Then
+    Private Function DirectoryExists(ByVal applicationDataPath As String) As Boolean
+        If Directory.Exists(applicationDataPath & "\Autodesk\Revit\Addins\2018") Then
             DirectoryExists = True
-        ElseIf Directory.CreateDirectory(XMLFIleName & "\Autodesk\Revit\Addins\2018").Exists Then
+        ElseIf Directory.CreateDirectory(applicationDataPath & "\Autodesk\Revit\Addins\2018").Exists Then
             DirectoryExists = True
         Else
             DirectoryExists = False
