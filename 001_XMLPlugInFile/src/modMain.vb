@@ -11,9 +11,7 @@ Module modMain
         ' split by the shell into several arguments, is rebuilt. For example, "C:\Program" and
         ' "Files\X\" become "C:\Program Files\X\".
         If UBound(args) >= 0 Then
-            Dim r As Integer = UBound(args)
-            initialpath = ""
-            For i = 0 To r
+            For i = 0 To UBound(args)
                 initialpath = initialpath & " " & args(i)
             Next
             initialpath = Trim(initialpath)
@@ -56,12 +54,11 @@ Module modMain
     ''' <summary>
     ''' Returns True only after all four commands are written. Otherwise errormsg holds the reason.
     ''' </summary>
-    Private Function WriteXMLFile(ByVal intialpath As String, ByRef errormsg As String) As Boolean
+    Private Function WriteXMLFile(ByVal installationpath As String, ByRef errormsg As String) As Boolean
         Dim SW As StreamWriter
 
         Try
             Dim allUserAplicationData As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-            Dim installationpath As String = intialpath
 
             ' This call takes the base folder, appends the Revit 2018 add-ins path and creates
             ' that folder if it is missing.
